@@ -1,0 +1,40 @@
+-- Tabla del ejemplo (T-SQL)
+CREATE TABLE Ventas (
+    Id INT NOT NULL PRIMARY KEY,
+    Cliente NVARCHAR(100) NOT NULL,
+    Ciudad NVARCHAR(60) NOT NULL,
+    Importe DECIMAL(10, 2) NOT NULL,
+    Fecha DATETIME NOT NULL
+);
+
+INSERT INTO Ventas (Id, Cliente, Ciudad, Importe, Fecha) VALUES
+(1, 'José Pérez', 'Sevilla', 1500.50, '2024-01-15'),
+(2, 'Ana Pérez', 'Madrid', 320.00, '2024-01-22'),
+(3, 'A & B Distribuciones', 'Bilbao', 7800.25, '2024-02-03'),
+(4, 'María Gómez', 'Valencia', 450.75, '2024-02-11'),
+(5, 'Ana López', 'Málaga', 99.90, '2024-02-19'),
+(6, 'Íñigo Martínez', 'Bilbao', 2300.00, '2024-03-01'),
+(7, 'Lucía Fernández', 'Córdoba', 640.40, '2024-03-09'),
+(8, 'Tomás Ruiz', 'Cádiz', 1210.10, '2024-03-18'),
+(9, 'Begoña Sánchez', 'Logroño', 75.00, '2024-03-27'),
+(10, 'Ramón Díaz', 'León', 980.00, '2024-04-04'),
+(11, 'Sofía Muñoz', 'Ávila', 3150.60, '2024-04-13'),
+(12, 'Andrés Álvarez', 'Jaén', 410.00, '2024-04-21'),
+(13, 'Inés Romero', 'Segovia', 555.55, '2024-05-02'),
+(14, 'Óscar Navarro', 'Zaragoza', 1890.00, '2024-05-10'),
+(15, 'Elena Torres', 'Girona', 260.30, '2024-05-19'),
+(16, 'Julián Domínguez', 'Cáceres', 720.00, '2024-05-28'),
+(17, 'Nuria Vázquez', 'Tarragona', 4100.00, '2024-06-06'),
+(18, 'Rubén Castro', 'Lugo', 130.20, '2024-06-15'),
+(19, 'Pilar Ortiz', 'Huelva', 860.00, '2024-06-24'),
+(20, 'Víctor Rubio', 'Almería', 2450.80, '2024-07-03'),
+(21, 'Carmen Molina', 'Toledo', 390.00, '2024-07-12'),
+(22, 'Adrián Delgado', 'Murcia', 1750.25, '2024-07-21'),
+(23, 'Raquel Morales', 'Badajoz', 610.00, '2024-07-30'),
+(24, 'Sergio Suárez', 'Oviedo', 95.50, '2024-08-08'),
+(25, 'Alicia Ortega', 'Alicante', 2980.00, '2024-08-17'),
+(26, 'Jesús Marín', 'Granada', 470.70, '2024-08-26'),
+(27, 'Rocío Iglesias', 'Huesca', 1320.00, '2024-09-04'),
+(28, 'Álvaro Santos', 'Soria', 205.00, '2024-09-13'),
+(29, 'Marta Garrido', 'Palencia', 5600.00, '2024-09-22'),
+(30, 'Ángel Serrano', 'Teruel', 830.90, '2024-10-01');

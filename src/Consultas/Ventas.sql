@@ -1,0 +1,4 @@
+-- Ventas: cliente, ciudad, importe y fecha de cada venta
+-- $TART --
+SELECT Id, Cliente, Ciudad, Importe, Fecha
+FROM Ventas
