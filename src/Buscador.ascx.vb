@@ -59,19 +59,22 @@ Public Partial Class Buscador
     ''' <returns>Devuelve el número de página actual que esta displayado en el buscador</returns>
     Public Property Pagina() As Int32
         Get
-            Return Convert.ToInt32(hddPagina.Value)
+            Return Convert.ToInt32(ddlPaginas.SelectedItem.Text)
         End Get
         Set(pPagina As Int32)
             hddPagina.Value = pPagina.ToString.Trim
+            ddlPaginas.Items.Clear()
+            ddlPaginas.Items.Add(hddPagina.Value)
         End Set
     End Property
 
     Public Property CantidadRegistros() As Int32
         Get
-            Return Convert.ToInt32(hddCantidadRegistros.Value)
+            Return Convert.ToInt32(ddlCantidadRegistros.SelectedValue)
         End Get
         Set(pCantidadRegistros As Int32)
             hddCantidadRegistros.Value = pCantidadRegistros.ToString.Trim
+            ddlCantidadRegistros.SelectedValue = hddCantidadRegistros.Value
         End Set
     End Property
 
@@ -309,10 +312,8 @@ Public Partial Class Buscador
                             End If
                     End Select
                 Else
-                    ' The text is split on single spaces, so two spaces in a row give an empty
-                    ' term. An empty term becomes LIKE '%' + '' + '%', which matches any non-null
-                    ' text.
-                    _terminos = txtBuscar.Text.Split(Space(1))
+                    ' The text is split on spaces; empty terms take no part.
+                    _terminos = txtBuscar.Text.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                     For Each termino As String In _terminos
                         valor = termino
                         Select Case columna.Tipo
@@ -401,7 +402,7 @@ Public Partial Class Buscador
                 'Construyendo la consulta final
                 pScript = "WITH Resultado AS ( " +
                                "SELECT" +
-                               vbTab + "*, ROW_NUMBER() OVER (ORDER BY " + OrderBy + ") AS RowNumber " +
+                               vbTab + "*, ROW_NUMBER() OVER (ORDER BY " + OrderBy + " " + TipoOrden + ") AS RowNumber " +
                                "FROM" +
                                vbTab + "(" + pScript + ") AS T " +
                           ") SELECT" +
@@ -607,7 +608,7 @@ Public Partial Class Buscador
             For cont = 0 To (_columnas.Count) - 1
                 ' Cell 0 is skipped. Column i of Columnas is read from cell i + 1 of the selected
                 ' row, so the grid's data cells must keep the same order as the result columns.
-                dFila(cont) = Me.grvBuscador.Rows(Me.RegistroSeleccionado).Cells(cont + 1).Text
+                dFila(cont) = Server.HtmlDecode(Me.grvBuscador.Rows(Me.RegistroSeleccionado).Cells(cont + 1).Text)
             Next
             dResultado.Rows.Add(dFila)
         End If
