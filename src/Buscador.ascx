@@ -13,7 +13,7 @@
         <asp:Panel ID="pnlBuscadorFiltros" runat="server">
             <asp:Label ID="lblEtiquetaBuscar" runat="server" Text="Buscar:" AssociatedControlID="txtBuscar" />
             <asp:TextBox ID="txtBuscar" runat="server" />
-            <asp:ImageButton ID="imgBuscar" runat="server" AlternateText="Buscar" ImageUrl="~/Imagenes/blanco.gif" />
+            <asp:ImageButton ID="imgBuscar" runat="server" AlternateText="Buscar" ImageUrl="~/Imagenes/buscar.gif" />
         </asp:Panel>
         <asp:MultiView ID="mtvBuscador" runat="server" ActiveViewIndex="0">
             <asp:View ID="vBuscador" runat="server">
@@ -38,7 +38,7 @@
             <asp:ListItem>1</asp:ListItem>
         </asp:DropDownList>
         <asp:Label ID="lblCantidadTotalPaginas" runat="server" Text="&nbsp; de 1 Páginas" />
-        <asp:ImageButton ID="btnActualizar" runat="server" AlternateText="Actualizar" ImageUrl="~/Imagenes/blanco.gif" />
+        <asp:ImageButton ID="btnActualizar" runat="server" AlternateText="Actualizar" ImageUrl="~/Imagenes/actualizar.gif" />
         <asp:HiddenField ID="hddConsulta" runat="server" />
         <asp:HiddenField ID="hddOrderBy" runat="server" />
         <asp:HiddenField ID="hddTipoOrden" runat="server" />

@@ -2,7 +2,7 @@
 <%@ Register TagPrefix="df" TagName="Buscador" Src="~/Buscador.ascx" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>DataFinder</title></head>
+<head runat="server"><meta charset="utf-8" /><title>DataFinder</title></head>
 <body>
     <form id="frmEjemplo" runat="server">
         <df:Buscador ID="fndVentas" runat="server" />
