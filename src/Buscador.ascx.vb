@@ -271,9 +271,14 @@ Public Partial Class Buscador
             cadena.Append("SELECT * FROM ( ")
             cadena.Append(pScript)
             cadena.Append(" ) K ")
-            ' Columnas is read from ViewState, so the filter only covers columns learned from an
-            ' earlier result set. On the first search, before any rows were bound, the list is
-            ' empty, no WHERE is added and every row is returned.
+            ' Columnas is read from ViewState: the columns learned from an earlier result set.
+            ' Before any rows were bound the list is empty, so the columns are read from a page
+            ' of the unfiltered query, without its RowNumber.
+            If Columnas.Count = 0 Then
+                Dim lEsquema As DataSet = EjecutarConsulta(pScript)
+                lEsquema.Tables(0).Columns.Remove("RowNumber")
+                ObtenerColumnas(lEsquema)
+            End If
             For Each columna As BuscadorColumna In Columnas
                 ' Text wrapped in double quotes is searched as one phrase. Every double quote is
                 ' removed, so the inner spaces stay part of the value.

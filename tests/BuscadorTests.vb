@@ -1,3 +1,4 @@
+Imports System.IO
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -19,6 +20,16 @@ Public Class BuscadorTests
     <Fact>
     Public Sub BuscaPorNombre()
         Assert.Equal("2,1", New Navegador().Buscar("Pérez").Ids())
+        ' Also with no rows bound before the search: the page was loaded while its query file was away.
+        Dim lArchivo = Path.Combine(Environment.GetEnvironmentVariable("DATAFINDER_SITE"), "Consultas", "Ventas.sql")
+        File.Move(lArchivo, lArchivo & ".bak")
+        Dim lPagina As Navegador
+        Try
+            lPagina = New Navegador()
+        Finally
+            File.Move(lArchivo & ".bak", lArchivo)
+        End Try
+        Assert.Equal("2,1", lPagina.Buscar("Pérez").Ids())
     End Sub
 
     <Fact>
