@@ -235,7 +235,7 @@ Public Partial Class Buscador
                 consulta = consulta.Substring(consulta.IndexOf("-- $TART --") + 11, consulta.Length - (consulta.IndexOf("-- $TART --") + 11))
                 consulta = consulta.Trim
                 'Validando que el archivo de consulta no tenga comando de inserción actualización o eliminación
-                If (consulta.ToUpper.IndexOf("INSERT") = -1 And consulta.ToUpper.IndexOf("UPDATE") = -1 And consulta.ToUpper.IndexOf("DELETE") = -1 And consulta.ToUpper.IndexOf("ORDER BY") = -1) Then
+                If Not RegularExpressions.Regex.IsMatch(consulta.ToUpper, "\b(INSERT|UPDATE|DELETE|ORDER BY)\b") Then
                     Return consulta
                 Else
                     'No se puede ejecutar un comando de inserción o actualización
@@ -280,10 +280,10 @@ Public Partial Class Buscador
                 ObtenerColumnas(lEsquema)
             End If
             For Each columna As BuscadorColumna In Columnas
-                ' Text wrapped in double quotes is searched as one phrase. Every double quote is
-                ' removed, so the inner spaces stay part of the value.
+                ' Text wrapped in double quotes is searched as one phrase. The outer spaces and
+                ' every double quote are removed, so the inner spaces stay part of the value.
                 If txtBuscar.Text.Trim.StartsWith("""") And txtBuscar.Text.Trim.EndsWith("""") Then
-                    valor = txtBuscar.Text.Replace("""", "")
+                    valor = txtBuscar.Text.Trim.Replace("""", "")
                     Select Case columna.Tipo
                         Case BuscadorTipoDato.Cadena
                             If Not _primeraCondicion Then
