@@ -170,7 +170,7 @@ Public Partial Class Buscador
     ''' <returns>Devuelve la cadena de conexión a la base de datos</returns>
     Private Function GetConexion() As String
         ' A connection string named by gConexion must exist in the configuration file.
-        Return ConfigurationManager.ConnectionStrings(gConexion.ToString()).ConnectionString
+        Return ConfigurationManager.ConnectionStrings(gConexion).ConnectionString
     End Function
 
     ''' <summary>
