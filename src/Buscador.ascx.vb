@@ -195,7 +195,7 @@ Public Partial Class Buscador
     ''' <remarks>El proceso define la lista de columnas existente en el grid, para poder construir las cláusulas en función al tipo de dato</remarks>
     Private Sub ObtenerColumnas(ByVal pDataSet As DataSet)
         Dim lstColumnas As New List(Of BuscadorColumna)
-        Dim lColumna As New BuscadorColumna
+        Dim lColumna As BuscadorColumna
         ' Only the first table is inspected. Types not listed here leave Tipo unset by this code.
         For Each columna As DataColumn In pDataSet.Tables(0).Columns
             lColumna = New BuscadorColumna
@@ -388,7 +388,7 @@ Public Partial Class Buscador
     ''' <returns>Conjunto de datos</returns>
     Private Function EjecutarConsulta(ByVal pScript As String) As DataSet
         Dim BD As New DataSet
-        Dim DA As New SqlDataAdapter
+        Dim DA As SqlDataAdapter
         Dim CNN As New SqlClient.SqlConnection(GetConexion)
         Dim _pagina As Integer = 0
         Dim _cantidad As Integer = 0
@@ -438,7 +438,7 @@ Public Partial Class Buscador
     ''' <returns>Cantidad de registros de a consulta</returns>
     Private Function ObtenerCantidadRegistros(pScript As String) As Integer
         Dim cantidadRegistros As Integer = 0
-        Dim lCommand As New SqlCommand
+        Dim lCommand As SqlCommand
         Dim lCnn As New SqlConnection(GetConexion)
         Try
             Try
@@ -485,8 +485,7 @@ Public Partial Class Buscador
         Try
             'Declarando variables
             Dim _nombreConsulta As String = ""
-            Dim _dataset As New DataSet
-            Dim _columnas As New List(Of BuscadorColumna)
+            Dim _dataset As DataSet
 
             'Rescatando el consulta SQL
             gMostrarExcepcion = False
@@ -554,7 +553,6 @@ Public Partial Class Buscador
         Dim pNumeroPagina As Integer
         Dim pSeleccionado As Integer = 0
         Dim pTotalPaginas As Integer = 0
-        Dim pInicio As Integer = 0
 
         'Rescatando la cantidad de registros por página y la página seleccionada
         pSeleccionado = Convert.ToInt32(ddlPaginas.SelectedItem.Text)
@@ -590,8 +588,7 @@ Public Partial Class Buscador
 
     Public Function FilaSeleccionada() As DataTable
         Dim dResultado As New DataTable
-        Dim _columnas As New List(Of BuscadorColumna)
-        Dim bdtDatos As New DataSet
+        Dim _columnas As List(Of BuscadorColumna)
         Dim dFila As DataRow
         Dim cont As Integer = 0
 
