@@ -484,7 +484,7 @@ Public Partial Class Buscador
     Public Overloads Sub DataBind()
         Try
             'Declarando variables
-            Dim _nombreConsulta As String = ""
+            Dim _consulta As String = ""
             Dim _dataset As DataSet
 
             'Rescatando el consulta SQL
@@ -497,13 +497,13 @@ Public Partial Class Buscador
                 ' well, so the user sees both.
                 Throw New Exception()
             End If
-            _nombreConsulta = ObtenerConsulta()
-            _nombreConsulta = ObtenerConsultaConFiltros(_nombreConsulta)
+            _consulta = ObtenerConsulta()
+            _consulta = ObtenerConsultaConFiltros(_consulta)
             ' The count must run before EjecutarConsulta. ConstruirLinks rebuilds ddlPaginas and
             ' moves its selection back into range, and EjecutarConsulta then reads that selection
             ' as the page to fetch.
-            ConstruirLinks(ObtenerCantidadRegistros(_nombreConsulta))
-            _dataset = EjecutarConsulta(_nombreConsulta)
+            ConstruirLinks(ObtenerCantidadRegistros(_consulta))
+            _dataset = EjecutarConsulta(_consulta)
 
             'Dando el formato al grid
             If _dataset.Tables.Count > 0 Then
